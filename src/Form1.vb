@@ -3,89 +3,103 @@ Imports System.IO.Ports
 Public Class Form1
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        If ComboBox1.SelectedItem Is Nothing Then Exit Sub
         Ser.PortName = CStr(ComboBox1.SelectedItem)
         Ser.Open()
 
-        Dim CommandPacket1 As Byte() = {&HFE, &H44, &H0, &H8, &H2}
-        AddCheckSum(CommandPacket1)
-        ' This repeats until a reply passes its checksum. Each attempt waits up to 90 ms, checking
-        ' every 5 ms.
-        Do
-            ' Drop bytes left from an earlier attempt so the read starts at the first byte of this
-            ' reply.
-            Ser.DiscardInBuffer()
-            Ser.Write(CommandPacket1, 0, CommandPacket1.Length)
+        Try
+            Dim CommandPacket1 As Byte() = {&HFE, &H44, &H0, &H8, &H2}
+            AddCheckSum(CommandPacket1)
+            ' This repeats until a reply passes its checksum, and gives up after 10 attempts. Each
+            ' attempt waits up to 90 ms, checking every 5 ms.
+            Dim Attempts As Integer = 0
+            Do
+                If Attempts = 10 Then Throw New TimeoutException("The sensor does not answer.")
+                Attempts += 1
+                ' Drop bytes left from an earlier attempt so the read starts at the first byte of this
+                ' reply.
+                Ser.DiscardInBuffer()
+                Ser.Write(CommandPacket1, 0, CommandPacket1.Length)
 
-            Dim TimeStamp As DateTime = Now
+                Dim TimeStamp As DateTime = Now
 
-            Do While Ser.BytesToRead < 7
-                If Now - TimeStamp > TimeSpan.FromMilliseconds(90) Then Exit Do
-                System.Threading.Thread.Sleep(5)
-            Loop
+                Do While Ser.BytesToRead < 7
+                    If Now - TimeStamp > TimeSpan.FromMilliseconds(90) Then Exit Do
+                    System.Threading.Thread.Sleep(5)
+                Loop
 
-            If Ser.BytesToRead >= 7 Then
-                Dim ReceivedPacket(6) As Byte
-                Ser.Read(ReceivedPacket, 0, 7)
+                If Ser.BytesToRead >= 7 Then
+                    Dim ReceivedPacket(6) As Byte
+                    Ser.Read(ReceivedPacket, 0, 7)
 
-                If ValidatePacket(ReceivedPacket) Then
-                    ' A 7-byte reply holds the value in bytes 3 and 4 and the CRC in bytes 5 and
-                    ' 6.
-                    Label4.Text = GetInteger(ReceivedPacket, 3)
-                    Exit Do
+                    If ValidatePacket(ReceivedPacket) Then
+                        ' A 7-byte reply holds the value in bytes 3 and 4 and the CRC in bytes 5 and
+                        ' 6.
+                        Label4.Text = GetInteger(ReceivedPacket, 3)
+                        Exit Do
+                    End If
                 End If
-            End If
-        Loop While True
+            Loop While True
 
 
-        Dim CommandPacket2 As Byte() = {&HFE, &H44, &H0, &H12, &H2}
-        AddCheckSum(CommandPacket2)
-        Do
-            Ser.DiscardInBuffer()
-            Ser.Write(CommandPacket2, 0, CommandPacket2.Length)
+            Dim CommandPacket2 As Byte() = {&HFE, &H44, &H0, &H12, &H2}
+            AddCheckSum(CommandPacket2)
+            Attempts = 0
+            Do
+                If Attempts = 10 Then Throw New TimeoutException("The sensor does not answer.")
+                Attempts += 1
+                Ser.DiscardInBuffer()
+                Ser.Write(CommandPacket2, 0, CommandPacket2.Length)
 
-            Dim TimeStamp As DateTime = Now
+                Dim TimeStamp As DateTime = Now
 
-            Do While Ser.BytesToRead < 7
-                If Now - TimeStamp > TimeSpan.FromMilliseconds(90) Then Exit Do
-                System.Threading.Thread.Sleep(5)
-            Loop
+                Do While Ser.BytesToRead < 7
+                    If Now - TimeStamp > TimeSpan.FromMilliseconds(90) Then Exit Do
+                    System.Threading.Thread.Sleep(5)
+                Loop
 
-            If Ser.BytesToRead >= 7 Then
-                Dim ReceivedPacket(6) As Byte
-                Ser.Read(ReceivedPacket, 0, 7)
+                If Ser.BytesToRead >= 7 Then
+                    Dim ReceivedPacket(6) As Byte
+                    Ser.Read(ReceivedPacket, 0, 7)
 
-                If ValidatePacket(ReceivedPacket) Then
-                    Label5.Text = GetInteger(ReceivedPacket, 3)
-                    Exit Do
+                    If ValidatePacket(ReceivedPacket) Then
+                        Label5.Text = GetInteger(ReceivedPacket, 3)
+                        Exit Do
+                    End If
                 End If
-            End If
-        Loop While True
+            Loop While True
 
-        Dim CommandPacket3 As Byte() = {&HFE, &H44, &H0, &H14, &H2}
-        AddCheckSum(CommandPacket3)
-        Do
-            Ser.DiscardInBuffer()
-            Ser.Write(CommandPacket3, 0, CommandPacket3.Length)
+            Dim CommandPacket3 As Byte() = {&HFE, &H44, &H0, &H14, &H2}
+            AddCheckSum(CommandPacket3)
+            Attempts = 0
+            Do
+                If Attempts = 10 Then Throw New TimeoutException("The sensor does not answer.")
+                Attempts += 1
+                Ser.DiscardInBuffer()
+                Ser.Write(CommandPacket3, 0, CommandPacket3.Length)
 
-            Dim TimeStamp As DateTime = Now
+                Dim TimeStamp As DateTime = Now
 
-            Do While Ser.BytesToRead < 7
-                If Now - TimeStamp > TimeSpan.FromMilliseconds(90) Then Exit Do
-                System.Threading.Thread.Sleep(5)
-            Loop
+                Do While Ser.BytesToRead < 7
+                    If Now - TimeStamp > TimeSpan.FromMilliseconds(90) Then Exit Do
+                    System.Threading.Thread.Sleep(5)
+                Loop
 
-            If Ser.BytesToRead >= 7 Then
-                Dim ReceivedPacket(6) As Byte
-                Ser.Read(ReceivedPacket, 0, 7)
+                If Ser.BytesToRead >= 7 Then
+                    Dim ReceivedPacket(6) As Byte
+                    Ser.Read(ReceivedPacket, 0, 7)
 
-                If ValidatePacket(ReceivedPacket) Then
-                    Label6.Text = GetInteger(ReceivedPacket, 3)
-                    Exit Do
+                    If ValidatePacket(ReceivedPacket) Then
+                        Label6.Text = GetInteger(ReceivedPacket, 3)
+                        Exit Do
+                    End If
                 End If
-            End If
-        Loop While True
-
-        Ser.Close()
+            Loop While True
+        Catch Ex As TimeoutException
+            MsgBox(Ex.Message)
+        Finally
+            Ser.Close()
+        End Try
 
     End Sub
 
@@ -206,33 +220,41 @@ Public Class Form1
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        If ComboBox1.SelectedItem Is Nothing Then Exit Sub
         Ser.PortName = CStr(ComboBox1.SelectedItem)
         Ser.Open()
 
-        Dim CommandPacket1 As Byte() = {&HFE, &H41, &H0, &H60, &H1, &H35}
-        AddCheckSum(CommandPacket1)
-        Do
-            Ser.DiscardInBuffer()
-            Ser.Write(CommandPacket1, 0, CommandPacket1.Length)
+        Try
+            Dim CommandPacket1 As Byte() = {&HFE, &H41, &H0, &H60, &H1, &H35}
+            AddCheckSum(CommandPacket1)
+            Dim Attempts As Integer = 0
+            Do
+                If Attempts = 10 Then Throw New TimeoutException("The sensor does not answer.")
+                Attempts += 1
+                Ser.DiscardInBuffer()
+                Ser.Write(CommandPacket1, 0, CommandPacket1.Length)
 
-            Dim TimeStamp As DateTime = Now
+                Dim TimeStamp As DateTime = Now
 
-            ' This reply is 4 bytes: two bytes followed by the CRC.
-            Do While Ser.BytesToRead < 4
-                If Now - TimeStamp > TimeSpan.FromMilliseconds(90) Then Exit Do
-                System.Threading.Thread.Sleep(5)
-            Loop
+                ' This reply is 4 bytes: two bytes followed by the CRC.
+                Do While Ser.BytesToRead < 4
+                    If Now - TimeStamp > TimeSpan.FromMilliseconds(90) Then Exit Do
+                    System.Threading.Thread.Sleep(5)
+                Loop
 
-            If Ser.BytesToRead >= 4 Then
-                Dim ReceivedPacket(3) As Byte
-                Ser.Read(ReceivedPacket, 0, 4)
+                If Ser.BytesToRead >= 4 Then
+                    Dim ReceivedPacket(3) As Byte
+                    Ser.Read(ReceivedPacket, 0, 4)
 
-                If ValidatePacket(ReceivedPacket) Then
-                    Exit Do
+                    If ValidatePacket(ReceivedPacket) Then
+                        Exit Do
+                    End If
                 End If
-            End If
-        Loop While True
-
-        Ser.Close()
+            Loop While True
+        Catch Ex As TimeoutException
+            MsgBox(Ex.Message)
+        Finally
+            Ser.Close()
+        End Try
     End Sub
 End Class
