@@ -209,13 +209,11 @@ Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim PortNames() As String
-        Dim PortName As String
         Dim PortNumber As Integer
 
         PortNames = System.IO.Ports.SerialPort.GetPortNames()
         For PortNumber = 0 To PortNames.Length - 1
-            PortName = PortNames(PortNumber)
-            ComboBox1.Items.Add(PortName)
+            ComboBox1.Items.Add(PortNames(PortNumber))
         Next
     End Sub
 
