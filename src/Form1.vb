@@ -137,7 +137,6 @@ Public Class Form1
         ' ByVal mNum As Integer       ' length of packet to be checked 
         ' Returns the CRC value as type Int64
 
-        Dim iTemp As UInt32
         Dim lCount As Integer
         Dim lTemp As UInt32
         '=============================================
@@ -149,9 +148,7 @@ Public Class Form1
 
         For lNum = 0 To mNum - 1
 
-            iTemp = lTemp
-
-            lTemp = iTemp Xor MB_aray(lNum)
+            lTemp = lTemp Xor MB_aray(lNum)
 
             For lCount = 0 To 7
 
